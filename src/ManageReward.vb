@@ -211,7 +211,7 @@ Public Class ManageReward
         End If
 
         objDB.sqlExecute("DROP TABLE IF EXISTS rewardproducts_temp", objCnn)
-        strSQL = "CREATE TABLE rewardproducts_temp (RewardPointID int(11) NOT NULL default '0',ProductID int(11) NOT NULL default '0',DiscountAmount decimal(18,2) NOT NULL default '0.00',DiscountPercent decimal(18,2) NOT NULL default '0.00',AmountOrPercent tinyint(1) NOT NULL default '0',PRIMARY KEY  (RewardPointID,ProductID)) TYPE=InnoDB"
+        strSQL = "CREATE TABLE rewardproducts_temp (RewardPointID int(11) NOT NULL default '0',ProductID int(11) NOT NULL default '0',DiscountAmount decimal(18,2) NOT NULL default '0.00',DiscountPercent decimal(18,2) NOT NULL default '0.00',AmountOrPercent tinyint(1) NOT NULL default '0',PRIMARY KEY  (RewardPointID,ProductID)) ENGINE=InnoDB"
         objDB.sqlExecute(strSQL, objCnn)
         objDB.sqlExecute("insert into rewardproducts_temp (RewardPointID,productid,discountamount,discountpercent,amountorpercent) select RewardPointID,productid,ProductPoints,0,1 from rewardproducts where " & sRewardPointFilter, objCnn)
 
