@@ -1,10 +1,10 @@
 #!/usr/bin/env bash
-# Starts a MariaDB server of its own on 127.0.0.1:3307 (a fresh data folder, default /tmp/rewardpoint-db)
+# Starts a MariaDB server of its own on 127.0.0.1:3307 (a fresh data folder in /tmp/rewardpoint-db)
 # and creates the database rewardpoint from src/RewardPoint.sql, for the user reward (password reward).
 set -e
 cd "$(dirname "$0")/.."
 command -v mariadbd >/dev/null || { apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mariadb-server; }
-DATA=${REWARD_DB_DIR:-/tmp/rewardpoint-db}
+DATA=/tmp/rewardpoint-db
 if [ -f "$DATA/pid" ]; then PID=$(cat "$DATA/pid"); kill "$PID" 2>/dev/null || true; while kill -0 "$PID" 2>/dev/null; do sleep 0.2; done; fi
 rm -rf "$DATA" && mkdir -p "$DATA"
 mariadb-install-db --no-defaults --user=root --datadir="$DATA" >"$DATA/install.log"
