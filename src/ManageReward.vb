@@ -210,8 +210,8 @@ Public Class ManageReward
             sRewardPointFilter = " RewardPointID=0"
         End If
 
-        objDB.sqlExecute("DROP TABLE IF EXISTS rewardproducts_temp", objCnn)
-        strSQL = "CREATE TABLE rewardproducts_temp (RewardPointID int(11) NOT NULL default '0',ProductID int(11) NOT NULL default '0',DiscountAmount decimal(18,2) NOT NULL default '0.00',DiscountPercent decimal(18,2) NOT NULL default '0.00',AmountOrPercent tinyint(1) NOT NULL default '0',PRIMARY KEY  (RewardPointID,ProductID)) ENGINE=InnoDB"
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS rewardproducts_temp", objCnn)
+        strSQL = "CREATE TEMPORARY TABLE rewardproducts_temp (RewardPointID int(11) NOT NULL default '0',ProductID int(11) NOT NULL default '0',DiscountAmount decimal(18,2) NOT NULL default '0.00',DiscountPercent decimal(18,2) NOT NULL default '0.00',AmountOrPercent tinyint(1) NOT NULL default '0',PRIMARY KEY  (RewardPointID,ProductID)) ENGINE=InnoDB"
         objDB.sqlExecute(strSQL, objCnn)
         objDB.sqlExecute("insert into rewardproducts_temp (RewardPointID,productid,discountamount,discountpercent,amountorpercent) select RewardPointID,productid,ProductPoints,0,1 from rewardproducts where " & sRewardPointFilter, objCnn)
 
@@ -239,7 +239,7 @@ Public Class ManageReward
             "WHERE a.Deleted=0 AND b.Deleted=0 AND c.Deleted=0 AND d.Deleted=0 AND d.ProductSet<>2 " & strFilt & " ORDER BY GroupCodeOrder,DeptCodeOrder,ProductCodeOrder"
         RewardProduct = objDB.List(strSQL, objCnn)
 
-        objDB.sqlExecute("DROP TABLE IF EXISTS rewardproducts_temp", objCnn)
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS rewardproducts_temp", objCnn)
 
     End Function
 

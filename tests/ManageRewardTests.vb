@@ -1,8 +1,5 @@
 Imports MySql.Data.MySqlClient
 Imports RewardModule.RewardPoint
-'RewardProduct creates and drops one shared table, so the tests run one at a time
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 'runs ManageReward against the server of db/start.sh, or the one that REWARD_DB names
 Public Class ManageRewardTests
     Implements IDisposable
@@ -131,6 +128,8 @@ Public Class ManageRewardTests
         Dim idOtherProduct As Integer = Insert("INSERT INTO Products (ProductDeptID,ProductCode) VALUES (" & idOtherDept & ",'1')")
         Dim idReward As Integer = Add("Products"), idOtherReward As Integer = Add("Other products")
         Scalar("INSERT INTO RewardProducts VALUES (" & idReward & "," & idProduct1 & ",5),(" & idOtherReward & "," & idProduct1 & ",7)")
+        'the scratch table of another terminal's RewardProduct, filled and not yet read
+        Scalar("CREATE OR REPLACE TABLE rewardproducts_temp SELECT ProductID,ProductPoints AS DiscountAmount FROM RewardProducts WHERE RewardPointID=" & idOtherReward)
 
         Dim objTable As DataTable = objReward.RewardProduct(idLevel, 0, 0, 0, idReward, objCnn)
         Assert.Equal({idProduct2, idProduct1}, Ids(objTable, "ProductID"))
@@ -140,6 +139,7 @@ Public Class ManageRewardTests
         Assert.Equal({idProduct1}, Ids(objReward.RewardProduct(0, idGroup1, 0, 0, idReward, objCnn), "ProductID"))
         Assert.Equal({idProduct2}, Ids(objReward.RewardProduct(0, 0, idDept2, 0, idReward, objCnn), "ProductID"))
         Assert.Equal({idProduct1}, Ids(objReward.RewardProduct(0, 0, 0, idProduct1, idReward, objCnn), "ProductID"))
+        Assert.Equal(7D, CDec(Scalar("SELECT DiscountAmount FROM rewardproducts_temp")))
     End Sub
 
 End Class
