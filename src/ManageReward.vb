@@ -131,7 +131,7 @@ Public Class ManageReward
         Dim strSQL2 As String = ""
         Dim sWeekly As String = "NULL"
         Dim sMonthly As String = "NULL"
-        Dim objRewardProduct As DataTable
+        Dim objRewardPoint As DataTable
         Dim ex As Exception
 
         If Trim(WeeklyString) <> "" Then
@@ -157,9 +157,9 @@ Public Class ManageReward
             ",RewardType=" & RewardType & ",CalculateType=" & CalculateType & ",EveryNType=" & EveryNType & _
             ",EveryNSame=" & EveryNSame & ",ProductAmount=" & ProductAmount.ToString & ",PriceAmount=" & PriceAmount.ToString & ",RewardPoint=" & RewardPoint.ToString & _
             ",AutoExec=" & AutoExec.ToString & " WHERE RewardPointID=" & RewardPointID.ToString
-            objRewardProduct = objDB.List("SELECT RewardPointID,RewardType FROM RewardPoint WHERE RewardPointID=" & RewardPointID.ToString, objCnn)
-            If objRewardProduct.Rows.Count > 0 Then
-                If objRewardProduct.Rows(0)("RewardType") <> CInt(RewardType) Then
+            objRewardPoint = objDB.List("SELECT RewardPointID,RewardType FROM RewardPoint WHERE RewardPointID=" & RewardPointID.ToString, objCnn)
+            If objRewardPoint.Rows.Count > 0 Then
+                If objRewardPoint.Rows(0)("RewardType") <> CInt(RewardType) Then
                     'delete all products admitted to reward programme as change of reward type
                     strSQL2 = "DELETE FROM RewardProducts WHERE RewardPointID=" & RewardPointID.ToString
                 End If
